@@ -45,9 +45,9 @@ Public Class CFEM3NLMenu
 
     Private Sub UFileAOpen(ByVal i As Integer)
 
-        ' Fstruct must be set before MatNLDat6 is created so the form reads this recent file.
+        ' Fmat must be set before MatNLDat6 is created so the form reads this recent file.
         ' Slots run from 1 to 6, matching UseFileA1 to UseFileA6.
-        CFEM3NLCom.Fstruct = CFEM3NLCom.UFileA(i)
+        CFEM3NLCom.Fmat = CFEM3NLCom.UFileA(i)
         CFEM3NLCom.InOut = 0
         Dim Fform As New MatNLDat6            '---- モデルデータ読込み（デフォルト）
         Fform.Show()

@@ -321,6 +321,8 @@ Public Class MatNLDat2
             If e.KeyCode = Keys.V Then
                 '   貼り付け処理
                 Call PasteTreat()
+                ' Mono's grid has also begun editing the current cell with this keystroke.
+                DataGrid1.CancelEdit()
             End If
         End If
 
