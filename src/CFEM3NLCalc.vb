@@ -309,19 +309,9 @@ Public Class CFEM3NLCalc
         Using SW As New System.IO.StreamWriter(Fy)
             SW.WriteLine(TitleS)
             SW.WriteLine(NN & "," & NE & "," & NB & "," & Niter & "," & Kconv)
-            For i = 1 To NN
-                SW.WriteLine(i & "," & Str(Disp(i, 1)) & "," & Str(Disp(i, 2)) & "," & Str(Disp(i, 3)))
-            Next i
-            For i = 1 To NE
-                SW.Write(i)
-                For m = 1 To 7
-                    SW.Write("," & Str(SigE(i, m)))
-                Next m
-                SW.WriteLine()
-            Next i
-            For i = 1 To NB
-                SW.WriteLine(i & "," & Str(ResB(i, 1)) & "," & Str(ResB(i, 2)) & "," & Str(ResB(i, 3)))
-            Next i
+            Call RowsOut(SW, NN, Disp, Function(v) Str(v))
+            Call RowsOut(SW, NE, SigE, Function(v) Str(v))
+            Call RowsOut(SW, NB, ResB, Function(v) Str(v))
         End Using
         Call TmpFileOut()
 

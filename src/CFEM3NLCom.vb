@@ -121,41 +121,60 @@ Public Module CFEM3NLCom
         Return s.Split(","c)
     End Function
 
+    '*****  n 行を読み、各行の先頭の番号の A(番号, 1..) に続く値を格納
+    Public Sub RowsIn(ByVal SR As System.IO.StreamReader, ByVal n As Integer, ByVal A(,) As Double)
+        For i As Integer = 1 To n
+            Dim fs() As String = Fields(SR)
+            For j As Integer = 1 To A.GetUpperBound(1)
+                A(CInt(fs(0)), j) = Val(fs(j))
+            Next j
+        Next i
+    End Sub
+
+    '*****  A(i, 1..) の n 行を「番号,値,...」の形で書き出す
+    Public Sub RowsOut(ByVal W As System.IO.TextWriter, ByVal n As Integer, ByVal A(,) As Double, ByVal fm As Func(Of Double, String))
+        For i As Integer = 1 To n
+            W.Write(i)
+            For j As Integer = 1 To A.GetUpperBound(1)
+                W.Write("," & fm(A(i, j)))
+            Next j
+            W.WriteLine()
+        Next i
+    End Sub
+
     '*****  材料データファイルの読み込み
     Public Sub DfileInput2U(ByVal f As String)
+        Dim title As String
         Dim a() As String
-        Dim k, i As Integer
-        Dim L As New List(Of String())
+        Dim P As New List(Of Single(,))     '   材料別の区分端の歪みと応力
 
+        '  すべて読めてから材料データを置き換える
         Using SR As New System.IO.StreamReader(f)
-            Dim title As String = SR.ReadLine()
-            Dim nmat As Integer = CInt(Fields(SR)(0))
-            Dim nmax As Integer = 1
-            For k = 1 To nmat
-                a = Fields(SR)
-                L.Add(a)
-                If CInt(a(1)) > nmax Then nmax = CInt(a(1))
-                For i = 0 To CInt(a(1))
-                    L.Add(Fields(SR))
+            title = SR.ReadLine()
+            For k As Integer = 1 To CInt(Fields(SR)(0))
+                Dim pts(CInt(Fields(SR)(1)), 1) As Single
+                For i As Integer = 0 To pts.GetUpperBound(0)
+                    a = Fields(SR)
+                    pts(i, 0) = CSng(Val(a(1)))
+                    pts(i, 1) = CSng(Val(a(2)))
                 Next i
+                P.Add(pts)
             Next k
-
-            TitleM = title
-            NmatC = nmat
-            NMdivMax = nmax
-            ReDim NMdiv(NmatC)
-            ReDim EpsMat(NmatC, NMdivMax)
-            ReDim SigmaMat(NmatC, NMdivMax)
         End Using
 
-        i = 0
-        For k = 1 To NmatC
-            NMdiv(k) = CInt(L(i)(1))
-            For j As Integer = 0 To NMdiv(k)
-                EpsMat(k, j) = CSng(Val(L(i + 1 + j)(1)))
-                SigmaMat(k, j) = CSng(Val(L(i + 1 + j)(2)))
-            Next j
-            i = i + NMdiv(k) + 2
+        TitleM = title
+        NmatC = P.Count
+        NMdivMax = 1
+        For Each pts In P
+            NMdivMax = Math.Max(NMdivMax, pts.GetUpperBound(0))
+        Next pts
+        ReDim NMdiv(NmatC), EpsMat(NmatC, NMdivMax), SigmaMat(NmatC, NMdivMax)
+        For k As Integer = 1 To NmatC
+            NMdiv(k) = P(k - 1).GetUpperBound(0)
+            For i As Integer = 0 To NMdiv(k)
+                EpsMat(k, i) = P(k - 1)(i, 0)
+                SigmaMat(k, i) = P(k - 1)(i, 1)
+            Next i
         Next k
     End Sub
 
@@ -186,13 +205,7 @@ Public Module CFEM3NLCom
             ReDim MatE(NE), PoisE(NE), NodeE(NE, 8)
             ReDim MatB(NB), AreaB(NB), NodeB(NB, 2)
 
-            For i = 1 To NN
-                a = Fields(SR)
-                n = CInt(a(0))
-                For j = 1 To 3
-                    XYZ(n, j) = Val(a(j))
-                Next j
-            Next i
+            Call RowsIn(SR, NN, XYZ)
             For i = 1 To NE
                 a = Fields(SR)
                 n = CInt(a(0))
@@ -216,12 +229,7 @@ Public Module CFEM3NLCom
                     IFix(CInt(a(0)), j) = CInt(a(j))
                 Next j
             Next i
-            For i = 1 To NL
-                a = Fields(SR)
-                For j = 1 To 3
-                    PLoad(CInt(a(0)), j) = Val(a(j))
-                Next j
-            Next i
+            Call RowsIn(SR, NL, PLoad)
         End Using
     End Sub
 

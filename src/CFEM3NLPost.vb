@@ -18,7 +18,6 @@ Public Class CFEM3NLPost
     '*****  解析結果ファイルの読み込み（構造データの読み込みの後）
     Private Sub ResFileIn(ByVal f As String)
         Dim a() As String
-        Dim i, j As Integer
 
         ReDim Disp(NN, 3), SigE(NE, 7), ResB(NB, 3)
         Using SR As New System.IO.StreamReader(f)
@@ -26,24 +25,9 @@ Public Class CFEM3NLPost
             a = Fields(SR)
             Niter = CInt(a(3))
             Kconv = CInt(a(4))
-            For i = 1 To NN
-                a = Fields(SR)
-                For j = 1 To 3
-                    Disp(CInt(a(0)), j) = Val(a(j))
-                Next j
-            Next i
-            For i = 1 To NE
-                a = Fields(SR)
-                For j = 1 To 7
-                    SigE(CInt(a(0)), j) = Val(a(j))
-                Next j
-            Next i
-            For i = 1 To NB
-                a = Fields(SR)
-                For j = 1 To 3
-                    ResB(CInt(a(0)), j) = Val(a(j))
-                Next j
-            Next i
+            Call RowsIn(SR, NN, Disp)
+            Call RowsIn(SR, NE, SigE)
+            Call RowsIn(SR, NB, ResB)
         End Using
     End Sub
 
@@ -174,45 +158,29 @@ Public Class CFEM3NLPost
 
     '*****  端数処理した解析結果の一覧とファイル
     Private Sub RoundList()
-        Dim nd As Integer = Max(0, CInt(Val(TextBox1.Text)))
-        Dim f As String = "F" & nd
+        Dim f As String = "F" & Max(0, CInt(Val(TextBox1.Text)))
+        Dim fm As Func(Of Double, String) = Function(v) " " & Fmt(v, f)
         Dim fout As String = ""
-        Dim sb As New System.Text.StringBuilder
-        Dim i, j As Integer
+        Dim sw As New System.IO.StringWriter
 
-        sb.AppendLine(TitleS)
-        sb.AppendLine("節点変位").AppendLine("節点, ux, uy, uz")
-        For i = 1 To NN
-            sb.Append(i)
-            For j = 1 To 3
-                sb.Append(", " & Fmt(Disp(i, j), f))
-            Next j
-            sb.AppendLine()
-        Next i
+        sw.WriteLine(TitleS)
+        sw.WriteLine("節点変位")
+        sw.WriteLine("節点, ux, uy, uz")
+        Call RowsOut(sw, NN, Disp, fm)
         If NE > 0 Then
-            sb.AppendLine("立体要素の応力").AppendLine("要素, σx, σy, σz, τxy, τyz, τzx, 相当応力")
-            For i = 1 To NE
-                sb.Append(i)
-                For j = 1 To 7
-                    sb.Append(", " & Fmt(SigE(i, j), f))
-                Next j
-                sb.AppendLine()
-            Next i
+            sw.WriteLine("立体要素の応力")
+            sw.WriteLine("要素, σx, σy, σz, τxy, τyz, τzx, 相当応力")
+            Call RowsOut(sw, NE, SigE, fm)
         End If
         If NB > 0 Then
-            sb.AppendLine("部材要素").AppendLine("部材, 軸歪み, 軸応力, 軸力")
-            For i = 1 To NB
-                sb.Append(i)
-                For j = 1 To 3
-                    sb.Append(", " & Fmt(ResB(i, j), f))
-                Next j
-                sb.AppendLine()
-            Next i
+            sw.WriteLine("部材要素")
+            sw.WriteLine("部材, 軸歪み, 軸応力, 軸力")
+            Call RowsOut(sw, NB, ResB, fm)
         End If
 
-        TextBox2.Text = sb.ToString()
+        TextBox2.Text = sw.ToString()
         Call FileName(Fy, fout)
-        System.IO.File.WriteAllText(fout & "_R.txt", sb.ToString())
+        System.IO.File.WriteAllText(fout & "_R.txt", sw.ToString())
     End Sub
 
     '*****  主要値の表示

@@ -37,7 +37,7 @@ Public Class MaterialTests
         Dim d As String = NewDir()
         CFEM3NLCom.DfileInput2U(WriteFile(d, "in.dat", Mat))
         Assert.ThrowsAny(Of Exception)(Sub() CFEM3NLCom.DfileInput2U(WriteFile(d, "bad.dat", "title" & vbLf & "two" & vbLf)))
-        Assert.ThrowsAny(Of Exception)(Sub() CFEM3NLCom.DfileInput2U(WriteFile(d, "short.dat", "title" & vbLf & "1" & vbLf & "1,3" & vbLf & "0,0,0" & vbLf)))
+        Assert.ThrowsAny(Of Exception)(Sub() CFEM3NLCom.DfileInput2U(WriteFile(d, "short.dat", "title" & vbLf & "1" & vbLf & "1,3" & vbLf & "0,0,0" & vbLf & "1,.001" & vbLf)))
         Assert.Equal("steel", CFEM3NLCom.TitleM)
         Assert.Equal(2, CFEM3NLCom.NMdiv(1))
     End Sub
