@@ -34,8 +34,8 @@ Module TestData
     End Function
 
     ' Reads a material file and analyses a structure file with it, as the calculation form does after its dialog.
-    Public Function Analyse(ByVal d As String, ByVal struct As String, Optional ByVal mat As String = Mat) As String
-        CFEM3NLCom.DfileInput2U(WriteFile(d, "m.dat", mat))
+    Public Function Analyse(ByVal d As String, ByVal struct As String) As String
+        CFEM3NLCom.DfileInput2U(WriteFile(d, "m.dat", Mat))
         CFEM3NLCom.Fstruct = WriteFile(d, "s.dat", struct)
         Return New CFEM3NLCalc().CalcRun()
     End Function
