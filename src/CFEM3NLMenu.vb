@@ -45,6 +45,12 @@ Public Class CFEM3NLMenu
 
     Private Sub UFileAOpen(ByVal i As Integer)
 
+        Dim code As Integer
+
+        ' Like the other loads, unsaved material data is checked first, and 7 cancels.
+        CFEM3NLCom.DataStoreCheck(code)
+        If code = 7 Then Exit Sub
+
         ' Fmat must be set before MatNLDat6 is created so the form reads this recent file.
         ' Slots run from 1 to 6, matching UseFileA1 to UseFileA6.
         CFEM3NLCom.Fmat = CFEM3NLCom.UFileA(i)

@@ -316,9 +316,10 @@ Public Class MatNLDat2
     '******  データグリッドKeyDown
     Private Sub DataGrid1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles DataGrid1.KeyDown
 
-        ' Ctrl+V pastes like Button4. Any key, not only an edit, marks the data as changed.
+        ' Ctrl+V pastes like Button4, so only in KStage 1, where Button4 is shown. Any key, not
+        ' only an edit, marks the data as changed.
         If (e.Modifiers And Keys.Control) = Keys.Control Then
-            If e.KeyCode = Keys.V Then
+            If e.KeyCode = Keys.V And CFEM3NLCom.KStage = 1 Then
                 '   貼り付け処理
                 Call PasteTreat()
                 ' Mono's grid has also begun editing the current cell with this keystroke.

@@ -101,6 +101,8 @@ Public Class MatNLDat6
             '*****	データの読み込み、または書き出し
             If CFEM3NLCom.InOut = 0 Then
                 Call DfileIn()
+                ' A failed read has closed the form and keeps the change flag, history and names.
+                If CFEM3NLCom.KfileOK = 0 Then Exit Sub
             Else
                 Call CFEM3NLCom.DfileOut2U(CFEM3NLCom.Fmat)
             End If

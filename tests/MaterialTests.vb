@@ -55,19 +55,24 @@ Public Class MaterialTests
         f1.Button1.PerformClick()
         Dim f2 As MatNLDat2 = Application.OpenForms.OfType(Of MatNLDat2).Last()
 
+        Dim ctrlV = Sub() GetType(MatNLDat2).GetMethod("DataGrid1_KeyDown", BindingFlags.NonPublic Or BindingFlags.Instance) _
+            .Invoke(f2, {f2.DataGrid1, New KeyEventArgs(Keys.Control Or Keys.V)})
+
+        ' Ctrl+V pastes nothing into the counts.
+        Clipboard.SetText("0.001" & vbTab & "200" & vbCrLf & "0.011" & vbTab & "400" & vbCrLf)
         f2.DataGrid1.Item(1, 0).Value = "2"
+        ctrlV()
+        Assert.Equal("2", f2.DataGrid1.Item(1, 0).Value)
         f2.Button1.PerformClick()
         Assert.Equal(3, f2.DataGrid1.RowCount)
 
         ' Paste two rows at point 1, undo, then paste again with Ctrl+V.
-        Clipboard.SetText("0.001" & vbTab & "200" & vbCrLf & "0.011" & vbTab & "400" & vbCrLf)
         f2.DataGrid1.CurrentCell = f2.DataGrid1.Item(1, 1)
         f2.Button4.PerformClick()
         Assert.Equal("400", f2.DataGrid1.Item(2, 2).Value)
         f2.Button5.PerformClick()
         Assert.Equal(0.0, Val(f2.DataGrid1.Item(2, 2).Value))
-        GetType(MatNLDat2).GetMethod("DataGrid1_KeyDown", BindingFlags.NonPublic Or BindingFlags.Instance) _
-            .Invoke(f2, {f2.DataGrid1, New KeyEventArgs(Keys.Control Or Keys.V)})
+        ctrlV()
         Assert.Equal(1, CFEM3NLCom.KdataChange)
 
         f2.Button1.PerformClick()
