@@ -106,7 +106,7 @@ Public Module CFEM3NLCom
         name = System.IO.Path.ChangeExtension(f, Nothing)
     End Sub
 
-    '*****  変更した材料データの保存の確認；7(No) で中止
+    '*****  変更した材料データの保存の確認；No で中止
     Public Sub DataStoreCheck(ByRef code As Integer)
         code = 0
         If KdataChange > 0 Then

@@ -47,9 +47,9 @@ Public Class CFEM3NLMenu
 
         Dim code As Integer
 
-        ' Like the other loads, unsaved material data is checked first, and 7 cancels.
+        ' Like the other loads, unsaved material data is checked first, and No cancels.
         CFEM3NLCom.DataStoreCheck(code)
-        If code = 7 Then Exit Sub
+        If code = MsgBoxResult.No Then Exit Sub
 
         ' Fmat must be set before MatNLDat6 is created so the form reads this recent file.
         ' Slots run from 1 to 6, matching UseFileA1 to UseFileA6.
@@ -140,9 +140,9 @@ Public Class CFEM3NLMenu
 
         Dim code As Integer
 
-        ' DataStoreCheck returns a code, and 7 cancels the action, so nothing is opened or ended.
+        ' DataStoreCheck returns the answer, and No cancels the action, so nothing is opened or ended.
         CFEM3NLCom.DataStoreCheck(code)
-        If code = 7 Then Exit Sub
+        If code = MsgBoxResult.No Then Exit Sub
 
         Dim form As New CFEM3NLCalc
         form.Show()
@@ -155,7 +155,7 @@ Public Class CFEM3NLMenu
         Dim code As Integer
 
         CFEM3NLCom.DataStoreCheck(code)
-        If code = 7 Then Exit Sub
+        If code = MsgBoxResult.No Then Exit Sub
 
         ' KindPost tells CFEM3NLPost which view to show and must be set before the form is
         ' created. 1 is contour, 2 displacement, 3 stress, 4 rounding and 5 key values.
@@ -171,7 +171,7 @@ Public Class CFEM3NLMenu
         Dim code As Integer
 
         CFEM3NLCom.DataStoreCheck(code)
-        If code = 7 Then Exit Sub
+        If code = MsgBoxResult.No Then Exit Sub
 
         CFEM3NLCom.KindPost = 2
         Dim form As New CFEM3NLPost
@@ -185,7 +185,7 @@ Public Class CFEM3NLMenu
         Dim code As Integer
 
         CFEM3NLCom.DataStoreCheck(code)
-        If code = 7 Then Exit Sub
+        If code = MsgBoxResult.No Then Exit Sub
 
         CFEM3NLCom.KindPost = 3
         Dim form As New CFEM3NLPost
@@ -199,7 +199,7 @@ Public Class CFEM3NLMenu
         Dim code As Integer
 
         CFEM3NLCom.DataStoreCheck(code)
-        If code = 7 Then Exit Sub
+        If code = MsgBoxResult.No Then Exit Sub
 
         CFEM3NLCom.KindPost = 4
         Dim form As New CFEM3NLPost
@@ -213,7 +213,7 @@ Public Class CFEM3NLMenu
         Dim code As Integer
 
         CFEM3NLCom.DataStoreCheck(code)
-        If code = 7 Then Exit Sub
+        If code = MsgBoxResult.No Then Exit Sub
 
         End
 
@@ -225,7 +225,7 @@ Public Class CFEM3NLMenu
         Dim code As Integer
 
         CFEM3NLCom.DataStoreCheck(code)
-        If code = 7 Then Exit Sub
+        If code = MsgBoxResult.No Then Exit Sub
 
         ' InOut 0 opens MatNLDat6 for reading. MenuFile2 opens the same form with 1 to save.
         CFEM3NLCom.InOut = 0
@@ -332,7 +332,7 @@ Public Class CFEM3NLMenu
         Dim code As Integer
 
         CFEM3NLCom.DataStoreCheck(code)
-        If code = 7 Then Exit Sub
+        If code = MsgBoxResult.No Then Exit Sub
 
         CFEM3NLCom.KindPost = 5
         Dim form As New CFEM3NLPost
