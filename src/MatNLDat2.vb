@@ -178,8 +178,8 @@ Public Class MatNLDat2
         Dim Kmax As Integer     '   対象の列番号
         Dim row() As String
         Dim column() As String
-        Dim RowDiv() As Char = {Chr(13)}
-        Dim DataDiv() As Char = {Chr(9), Chr(44)}
+        Dim RowDiv() As Char = {ControlChars.Cr}
+        Dim DataDiv() As Char = {ControlChars.Tab, ","c}
 
         '   貼り付けデータの抽出
         If Not System.Windows.Forms.Clipboard.GetDataObject().GetDataPresent _
@@ -191,7 +191,7 @@ Public Class MatNLDat2
 
         ' LF is dropped and the text split on CR, so CRLF and CR line ends each give one row. A
         ' trailing line end leaves an empty last row, which is not pasted.
-        row = System.Windows.Forms.Clipboard.GetText.Replace(Chr(10), "").Split(RowDiv)
+        row = System.Windows.Forms.Clipboard.GetText.Replace(ControlChars.Lf, "").Split(RowDiv)
         iymax = row.Length
         If row(iymax - 1) = "" Then iymax = iymax - 1
         ix = DataGrid1.CurrentCell.ColumnIndex      '  現在のデータビューの列番号
