@@ -2,12 +2,12 @@ Public Class MatNLDat1
     Dim Nmatb As Integer
 
     Private Sub MDatSet()
-        Dim i, j, NMdivT As Integer
-        Dim NMdivP(Nmatb) As Integer       'NMdivTの一時配列
+        Dim i, j As Integer
+        Dim NMdivP(Nmatb) As Integer       'NMdivの一時配列
         Dim NMdivMaxP As Integer
-        'EpsMatT(*,*)の一時配列
+        'EpsMat(*,*)の一時配列
         Dim EpsMatP(,) As Single
-        'SigmaMatT(*,*)の一時配列
+        'SigmaMat(*,*)の一時配列
         Dim SigmaMatP(,) As Single
 
         NMdivMaxP = 1
@@ -21,8 +21,7 @@ Public Class MatNLDat1
         ReDim EpsMatP(Nmatb, NMdivMaxP)
         ReDim SigmaMatP(Nmatb, NMdivMaxP)
         For i = 1 To Nmatb
-            NMdivT = NMdiv(i)
-            For j = 0 To NMdivT
+            For j = 0 To NMdiv(i)
                 EpsMatP(i, j) = EpsMat(i, j)
                 SigmaMatP(i, j) = SigmaMat(i, j)
             Next j

@@ -131,12 +131,10 @@ Public Class MatNLDat2
             Dim NMdivMaxU As Integer = CFEM3NLCom.NMdivMax
             Dim Eps0(,) As Single = New Single(CFEM3NLCom.NmatC, NMdivMaxU) {}
             Dim Sig0(,) As Single = New Single(CFEM3NLCom.NmatC, NMdivMaxU) {}
-            Dim ix As Integer
 
             '  退避
             For i = 1 To CFEM3NLCom.NmatC
-                ix = CFEM3NLCom.NMdiv(i)
-                For j = 0 To ix
+                For j = 0 To CFEM3NLCom.NMdiv(i)
                     Eps0(i, j) = CFEM3NLCom.EpsMat(i, j)
                     Sig0(i, j) = CFEM3NLCom.SigmaMat(i, j)
                 Next j
@@ -148,8 +146,7 @@ Public Class MatNLDat2
 
             '  データに戻す
             For i = 1 To CFEM3NLCom.NmatC
-                ix = CFEM3NLCom.NMdiv(i)
-                For j = 0 To ix
+                For j = 0 To CFEM3NLCom.NMdiv(i)
                     CFEM3NLCom.EpsMat(i, j) = Eps0(i, j)
                     CFEM3NLCom.SigmaMat(i, j) = Sig0(i, j)
                 Next j

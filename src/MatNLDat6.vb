@@ -38,7 +38,6 @@ Public Class MatNLDat6
         If IEC < 0 Then
             CFEM3NLCom.KfileOK = 0
             MsgBox("材料データファイルを読み込めません！", MsgBoxStyle.OkOnly, "ファイルエラー")
-            CFEM3NLCom.KfileOK = 0
             Me.Close()
         End If
         
